@@ -1,0 +1,1 @@
+<%@ Page Language="C#" %><%: Request.QueryString.Get("Message") %>

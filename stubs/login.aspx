@@ -1,0 +1,2 @@
+<%-- Stand-in for the larger program's sign-in: see login.aspx.vb. --%>
+<%@ Page Language="C#" Inherits="Login" %>
