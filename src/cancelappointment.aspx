@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="false" CodeBehind="cancelappointment.aspx.vb" Inherits="BlockAppointment" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="BlockAppointment" %>
 <html>
 <head><script src="/javascript/jquery/jquery.min.js"></script></head>
 <body>

@@ -82,7 +82,7 @@ Public Class BlockAppointment
             oRadiologyDTO.Remarks = txtCancelRemarks.Value.Trim
             oRadiologyDTO.UserCode = Session("UserCode")
             bresults = oAppoinment.CancelAppoinment(oRadiologyDTO)
-            RunScript("window.parent.$('#AppointmentDiv').dialog('close');")
+            If bresults Then RunScript("window.parent.$('#AppointmentDiv').dialog('close');") Else ShowMessage("Failed to Cancel Appointment.", True)
         Catch ex As Exception
             ShowMessage(ex.Message, True)
         End Try
@@ -94,7 +94,7 @@ Public Class BlockAppointment
 
     Private Sub ShowMessage(ByVal sMessage As String, Optional ByVal bAutoHide As Boolean = True)
         Dim sScript As String
-        sScript = "$('#divMessage').html('" & sMessage & "');"
+        sScript = "$('#divMessage').html('" & HttpUtility.JavaScriptStringEncode(HttpUtility.HtmlEncode(sMessage)) & "');"
         sScript += "$('#divMessage').show();"
         If bAutoHide Then
             sScript &= "$('#divMessage').delay(6000).fadeOut('slow');"
