@@ -71,7 +71,6 @@ Public Class BlockAppointment
         Try
             Dim oAppoinment As New CssdBLL, bresults As Boolean
             Dim oRadiologyDTO As New RadiologyDTO
-            Dim ogenfn As New GenFunction
             If txtCancelRemarks.Value.Trim.Length = 0 Then
                 ShowMessage("Enter Reason for Cancellation", True)
                 txtCancelRemarks.Focus()
