@@ -44,7 +44,7 @@ Public Class BlockAppointment
                     strFromTime = sTimes(0)
                     sTime = sTimes(1)
                     BlockTime = CLng(sTime)
-                    Dim oRadiologyDTO As New RadiologyDTO
+                    Dim oRadiologyDTO As RadiologyDTO
                     oRadiologyDTO = oAppoinment.GetAppoinmentDTO(Request("AppSerial").Trim)
 
                     lblPatient.InnerText = IIf(oRadiologyDTO.PatientNo.Trim.Length = 0, "", oRadiologyDTO.PatientNo.Trim & " - ") & Replace(oRadiologyDTO.Salutation & "." & oRadiologyDTO.PatientName.Trim, "..", ".")
@@ -70,7 +70,7 @@ Public Class BlockAppointment
     Protected Sub btnSaveAppointment_ServerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSaveAppointment.ServerClick
         Try
             Dim oAppoinment As New CssdBLL, bresults As Boolean
-            Dim oRadiologyDTO As New RadiologyDTO
+            Dim oRadiologyDTO As RadiologyDTO
             If txtCancelRemarks.Value.Trim.Length = 0 Then
                 ShowMessage("Enter Reason for Cancellation", True)
                 txtCancelRemarks.Focus()
