@@ -35,15 +35,14 @@ Public Class BlockAppointment
         End If
         If Not IsPostBack Then
             Dim oAppoinment As New CssdBLL
-            Dim BlockTime As Long, strFromTime As String, sTime As String
+            Dim BlockTime As Long, strFromTime As String
             Dim sTimes() As String
             Dim ogenfn As New GenFunction
             Try
                 If Not IsNothing(Request("AppSerial")) Then
                     sTimes = Request("Time").Trim.Split("-"c)
                     strFromTime = sTimes(0)
-                    sTime = sTimes(1)
-                    BlockTime = CLng(sTime)
+                    BlockTime = CLng(sTimes(1))
                     Dim oRadiologyDTO As RadiologyDTO
                     oRadiologyDTO = oAppoinment.GetAppoinmentDTO(Request("AppSerial").Trim)
 
